@@ -505,3 +505,10 @@ Friend Class UIFramework
     End Function
 
 End Class
+
+''' <summary>
+''' The designer's palette choice. UIButton has one look, so PaletteMode keeps nothing.
+''' </summary>
+Friend Enum PaletteMode
+    Office2010Black
+End Enum

@@ -292,7 +292,6 @@ Public Class DesktopCaptureServer
     Private Sub _CaptureThread()
         Try
 
-            Dim test = Kernel32.GetCurrentThread()
             Dim data As New DesktopCaptureData()
             Dim res As DesktopCaptureResult = DesktopCaptureResult.Completed
             While Not m_ExitThread
