@@ -76,6 +76,42 @@ Public Enum DesktopCaptureResult
     RegionNotReady = 20
     [Error] = 100
 End Enum
+
+''' <summary>
+''' Pixel formats. Only the desktop's own format is named: blue, green, red, alpha, 8 bits each,
+''' which is the BGRA every capture here produces.
+''' </summary>
+Public Enum DXGI_FORMAT
+    DXGI_FORMAT_B8G8R8A8_UNORM = 87
+End Enum
+
+''' <summary>
+''' D3D11CreateDevice must be given DRIVER_TYPE_UNKNOWN when it is given an adapter.
+''' </summary>
+Public Enum D3D_DRIVER_TYPE
+    D3D_DRIVER_TYPE_UNKNOWN = 0
+End Enum
+
+''' <summary>
+''' A staging texture lives where the CPU can read it; the GPU can only copy into it.
+''' </summary>
+Public Enum D3D11_USAGE
+    D3D11_USAGE_STAGING = 3
+End Enum
+
+''' <summary>
+''' Bits for D3D11_TEXTURE2D_DESC.CPUAccessFlags.
+''' </summary>
+Public Enum D3D11_CPU_ACCESS_FLAG
+    D3D11_CPU_ACCESS_READ = &H20000
+End Enum
+
+''' <summary>
+''' How ID3D11DeviceContext.Map opens a resource.
+''' </summary>
+Public Enum D3D11_MAP
+    D3D11_MAP_READ = 1
+End Enum
 #End Region
 
 #Region "DXGI Structures"
@@ -220,6 +256,113 @@ Public Structure DXGI_SURFACE_DESC
 
 End Structure
 
+''' <summary>
+''' Written by IDXGIAdapter.GetDesc. The description is a WCHAR[128], hence the Unicode character
+''' set; the three memory sizes are SIZE_T, so their size follows the process's bitness.
+''' </summary>
+<Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential, CharSet:=Runtime.InteropServices.CharSet.Unicode)>
+Public Structure DXGI_ADAPTER_DESC
+    <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=128)>
+    Public Description As String
+    Public VendorId As UInt32
+    Public DeviceId As UInt32
+    Public SubSysId As UInt32
+    Public Revision As UInt32
+    Public DedicatedVideoMemory As UIntPtr
+    Public DedicatedSystemMemory As UIntPtr
+    Public SharedSystemMemory As UIntPtr
+    Public AdapterLuid As LUID
+End Structure
+
+''' <summary>
+''' A locally unique identifier: the low 32 bits unsigned, the high 32 bits signed.
+''' </summary>
+Public Structure LUID
+    Public LowPart As UInt32
+    Public HighPart As Int32
+End Structure
+
+''' <summary>
+''' Written by IDXGIOutput1.GetDesc. DeviceName is a WCHAR[32], AttachedToDesktop a 4-byte BOOL,
+''' Monitor the HMONITOR.
+''' </summary>
+<Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential, CharSet:=Runtime.InteropServices.CharSet.Unicode)>
+Public Structure DXGI_OUTPUT_DESC
+    <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=32)>
+    Public DeviceName As String
+    ''' <summary>
+    ''' The output's place on the desktop, in desktop coordinates.
+    ''' </summary>
+    Public DesktopCoordinates As RECT
+    Public AttachedToDesktop As Boolean
+    Public Rotation As DXGI_MODE_ROTATION
+    Public Monitor As IntPtr
+End Structure
+
+''' <summary>
+''' The native RECT: edges, not a size. Right and Bottom are exclusive.
+''' </summary>
+Public Structure RECT
+    Public Left As Integer
+    Public Top As Integer
+    Public Right As Integer
+    Public Bottom As Integer
+End Structure
+
+''' <summary>
+''' Written by IDXGIOutputDuplication.AcquireNextFrame. The two times are LARGE_INTEGERs; the BOOLs
+''' are 4-byte Booleans.
+''' </summary>
+Public Structure DXGI_OUTDUPL_FRAME_INFO
+    Public LastPresentTime As Int64
+    Public LastMouseUpdateTime As Int64
+    Public AccumulatedFrames As UInt32
+    Public RectsCoalesced As Boolean
+    Public ProtectedContentMaskedOut As Boolean
+    Public PointerPosition As DXGI_OUTDUPL_POINTER_POSITION
+    Public TotalMetadataBufferSize As UInt32
+    Public PointerShapeBufferSize As UInt32
+End Structure
+
+''' <summary>
+''' Describes a texture for ID3D11Device.CreateTexture2D. Usage, BindFlags, CPUAccessFlags and
+''' MiscFlags follow SampleDesc, each 4 bytes.
+''' </summary>
+Public Structure D3D11_TEXTURE2D_DESC
+    Public Width As UInt32
+    Public Height As UInt32
+    Public MipLevels As UInt32
+    Public ArraySize As UInt32
+    Public Format As DXGI_FORMAT
+    Public SampleDesc As DXGI_SAMPLE_DESC
+    Public Usage As D3D11_USAGE
+    Public BindFlags As UInt32
+    Public CPUAccessFlags As UInt32
+    Public MiscFlags As UInt32
+End Structure
+
+''' <summary>
+''' Written by ID3D11DeviceContext.Map: pData is the first row, RowPitch the bytes from one row to
+''' the next (at least width times bytes per pixel, often more).
+''' </summary>
+Public Structure D3D11_MAPPED_SUBRESOURCE
+    Public pData As IntPtr
+    Public RowPitch As UInt32
+    Public DepthPitch As UInt32
+End Structure
+
+''' <summary>
+''' A box in a texture: right, bottom and back are exclusive, so a 2D box has front 0 and back 1.
+''' </summary>
+Public Structure D3D11_BOX
+    Public left As UInt32
+    Public top As UInt32
+    Public front As UInt32
+    Public right As UInt32
+    Public bottom As UInt32
+    Public back As UInt32
+End Structure
+
 #End Region
 
 #Region "ID3D11Device"
@@ -342,4 +485,42 @@ Public Interface ID3D11Device
     Function OpenSharedResource(hResource As IntPtr, ByRef ReturnedInterface As Guid, ByRef ppResource As ID3D11Texture2D) As Integer
 
 End Interface
+#End Region
+
+#Region "DXGI Functions"
+''' <summary>
+''' dxgi.dll: the factory that lists adapters and outputs, and the HRESULT the capture tests for.
+''' </summary>
+Friend Class DXGI
+
+    ''' <summary>
+    ''' AcquireNextFrame: no new frame came within the timeout.
+    ''' </summary>
+    Public Const DXGI_ERROR_WAIT_TIMEOUT As Integer = &H887A0027
+
+    ''' <summary>
+    ''' riid must be IDXGIFactory1's GUID, the type ppFactory is marshaled as.
+    ''' </summary>
+    <Runtime.InteropServices.DllImport("dxgi.dll")>
+    Public Shared Function CreateDXGIFactory1(ByRef riid As Guid, ByRef ppFactory As IDXGIFactory1) As Integer
+    End Function
+
+End Class
+
+''' <summary>
+''' d3d11.dll: a device on a given adapter, with its immediate context.
+''' </summary>
+Friend Class D3D11
+
+    Public Const D3D11_SDK_VERSION As UInteger = 7
+
+    ''' <summary>
+    ''' With an adapter, DriverType must be UNKNOWN. No feature-level list (null, 0) asks for the
+    ''' default levels; pFeatureLevel may be null.
+    ''' </summary>
+    <Runtime.InteropServices.DllImport("d3d11.dll")>
+    Public Shared Function D3D11CreateDevice(pAdapter As IDXGIAdapter1, DriverType As D3D_DRIVER_TYPE, Software As IntPtr, Flags As UInteger, pFeatureLevels As IntPtr, FeatureLevels As UInteger, SDKVersion As UInteger, ByRef ppDevice As ID3D11Device, pFeatureLevel As IntPtr, ByRef ppImmediateContext As ID3D11DeviceContext) As Integer
+    End Function
+
+End Class
 #End Region

@@ -26,15 +26,12 @@ Public Class OSXCaptureProvider
     End Function
 
     ''' <summary>
-    ''' Draws the pointer into data, whose top-left pixel is the desktop point (left, top).
+    ''' Draws the pointer into g, whose top-left pixel is the desktop point (left, top).
     ''' </summary>
-    Friend Shared Sub DrawCursor(data As DesktopCaptureData, left As Integer, top As Integer)
+    Friend Shared Sub DrawCursor(g As System.Drawing.Graphics, left As Integer, top As Integer)
         Dim c As Cursor = Cursors.Default
         Dim p As System.Drawing.Point = Cursor.Position
-        Using bmp As New System.Drawing.Bitmap(data.Size.Width, data.Size.Height, data.Stride, System.Drawing.Imaging.PixelFormat.Format32bppArgb, data.Data),
-              g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp)
-            c.Draw(g, New System.Drawing.Rectangle(p.X - left - c.HotSpot.X, p.Y - top - c.HotSpot.Y, c.Size.Width, c.Size.Height))
-        End Using
+        c.Draw(g, New System.Drawing.Rectangle(p.X - left - c.HotSpot.X, p.Y - top - c.HotSpot.Y, c.Size.Width, c.Size.Height))
     End Sub
 
     Private Class ScreenDisplay
@@ -61,6 +58,7 @@ Public Class OSXCaptureProvider
         ''' Read at each grab: the server changes ShowCursor on this object without a restart.
         ''' </summary>
         Private m_Settings As DesktopSettingsBase
+        Private m_Bitmap As System.Drawing.Bitmap
 
         Public Sub New(d As DesktopDisplay, s As DesktopSettingsBase)
             m_Display = d
@@ -80,20 +78,40 @@ Public Class OSXCaptureProvider
             If (x1 <= x0 OrElse y1 <= y0) Then
                 Return DesktopCaptureResult.RegionNotAvailable
             End If
-            data.NextFrame(rect.Size)
-            Using bmp As New System.Drawing.Bitmap(rect.Width, rect.Height, data.Stride, System.Drawing.Imaging.PixelFormat.Format32bppArgb, data.Data),
-                  g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp)
-                g.CopyFromScreen(d.X + x0, d.Y + y0, x0 - rect.X, y0 - rect.Y, New System.Drawing.Size(x1 - x0, y1 - y0))
-            End Using
-            If (m_Settings.ShowCursor) Then
-                DrawCursor(data, d.X + rect.X, d.Y + rect.Y)
+            If (m_Bitmap Is Nothing OrElse m_Bitmap.Width <> rect.Width OrElse m_Bitmap.Height <> rect.Height) Then
+                Dispose()
+                m_Bitmap = New System.Drawing.Bitmap(rect.Width, rect.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
             End If
+            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(m_Bitmap)
+                g.CopyFromScreen(d.X + x0, d.Y + y0, x0 - rect.X, y0 - rect.Y, New System.Drawing.Size(x1 - x0, y1 - y0))
+                If (m_Settings.ShowCursor) Then
+                    DrawCursor(g, d.X + rect.X, d.Y + rect.Y)
+                End If
+            End Using
+            data.NextFrame(rect.Size)
+            Dim bits As System.Drawing.Imaging.BitmapData = m_Bitmap.LockBits(New System.Drawing.Rectangle(0, 0, rect.Width, rect.Height), System.Drawing.Imaging.ImageLockMode.ReadOnly, m_Bitmap.PixelFormat)
+            Try
+                Dim row(data.Stride - 1) As Byte
+                For y As Integer = 0 To rect.Height - 1
+                    Runtime.InteropServices.Marshal.Copy(New IntPtr(bits.Scan0.ToInt64() + CLng(bits.Stride) * y), row, 0, data.Stride)
+                    Runtime.InteropServices.Marshal.Copy(row, 0, New IntPtr(data.Data.ToInt64() + CLng(data.Stride) * y), data.Stride)
+                Next
+            Finally
+                m_Bitmap.UnlockBits(bits)
+            End Try
             Return DesktopCaptureResult.Completed
         End Function
 
         Public Overrides Function IsInvalid() As Boolean
             Return False
         End Function
+
+        Public Overrides Sub Dispose()
+            If (m_Bitmap IsNot Nothing) Then
+                m_Bitmap.Dispose()
+                m_Bitmap = Nothing
+            End If
+        End Sub
     End Class
 
 End Class

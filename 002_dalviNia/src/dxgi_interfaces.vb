@@ -58,6 +58,61 @@ Public Interface IDXGIOutput
     <PreserveSig> Function SetDisplaySurfaceData() As Integer
     <PreserveSig> Function GetFrameStatistics() As Integer
 End Interface
+''' <summary>
+''' Declared whole, not inherited: the four IDXGIObject slots, the twelve IDXGIOutput slots in
+''' native order (GetDisplayModeList and GetDisplaySurfaceData included), then IDXGIOutput1's four.
+''' Only GetDesc and DuplicateOutput are called.
+''' </summary>
+<Guid("00cddea8-939b-4b83-a340-a685226666cc"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
+Public Interface IDXGIOutput1
+    <PreserveSig> Function SetPrivateData() As Integer
+    <PreserveSig> Function SetPrivateDataInterface() As Integer
+    <PreserveSig> Function GetPrivateData() As Integer
+    <PreserveSig> Function GetParent() As Integer
+    <PreserveSig> Function GetDesc(ByRef pDesc As DXGI_OUTPUT_DESC) As Integer
+    <PreserveSig> Function GetDisplayModeList() As Integer
+    <PreserveSig> Function FindClosestMatchingMode() As Integer
+    <PreserveSig> Function WaitForVBlank() As Integer
+    <PreserveSig> Function TakeOwnership() As Integer
+    <PreserveSig> Sub ReleaseOwnership()
+    <PreserveSig> Function GetGammaControlCapabilities() As Integer
+    <PreserveSig> Function SetGammaControl() As Integer
+    <PreserveSig> Function GetGammaControl() As Integer
+    <PreserveSig> Function SetDisplaySurface() As Integer
+    <PreserveSig> Function GetDisplaySurfaceData() As Integer
+    <PreserveSig> Function GetFrameStatistics() As Integer
+    <PreserveSig> Function GetDisplayModeList1() As Integer
+    <PreserveSig> Function FindClosestMatchingMode1() As Integer
+    <PreserveSig> Function GetDisplaySurfaceData1() As Integer
+    ''' <summary>
+    ''' pDevice must be a device created on this output's adapter. Fails while this process already
+    ''' duplicates the output, so the old duplication is released before a new one is asked for.
+    ''' </summary>
+    <PreserveSig> Function DuplicateOutput(ByVal pDevice As ID3D11Device, ByRef ppOutputDuplication As IDXGIOutputDuplication) As Integer
+End Interface
+''' <summary>
+''' The four IDXGIObject slots, then the duplication's eight in native order.
+''' </summary>
+<Guid("191cfac3-a341-470d-b26e-a864f428319c"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
+Public Interface IDXGIOutputDuplication
+    <PreserveSig> Function SetPrivateData() As Integer
+    <PreserveSig> Function SetPrivateDataInterface() As Integer
+    <PreserveSig> Function GetPrivateData() As Integer
+    <PreserveSig> Function GetParent() As Integer
+    <PreserveSig> Sub GetDesc()
+    ''' <summary>
+    ''' The desktop image comes back as an IDXGIResource; declaring it as ID3D11Texture2D makes the
+    ''' marshaler query that interface, which the desktop surface has. Each acquired frame needs
+    ''' ReleaseFrame before the next AcquireNextFrame.
+    ''' </summary>
+    <PreserveSig> Function AcquireNextFrame(ByVal TimeoutInMilliseconds As UInteger, ByRef pFrameInfo As DXGI_OUTDUPL_FRAME_INFO, ByRef ppDesktopResource As ID3D11Texture2D) As Integer
+    <PreserveSig> Function GetFrameDirtyRects() As Integer
+    <PreserveSig> Function GetFrameMoveRects() As Integer
+    <PreserveSig> Function GetFramePointerShape() As Integer
+    <PreserveSig> Function MapDesktopSurface() As Integer
+    <PreserveSig> Function UnMapDesktopSurface() As Integer
+    <PreserveSig> Function ReleaseFrame() As Integer
+End Interface
 <Guid("770aae78-f26f-4dba-a829-253c83d1b387"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
 Public Interface IDXGIFactory1
     <PreserveSig> Function SetPrivateData() As Integer

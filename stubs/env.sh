@@ -1,0 +1,21 @@
+# Sourced by test.sh and start.sh: builds the stand-ins, brings up what the program needs here and
+# sets the environment that points it at them.
+#   stubs/ndi        NDI runtime stand-in (libndi.so), found through LD_LIBRARY_PATH
+#   stubs/caffeinate macOS caffeinate stand-in, found through PATH
+#   stubs/pulse      the real PulseAudio with the "Loopback" null sink
+#   stubs/updates    update-server stand-in, reached through http_proxy
+#   stubs/firewall   Windows Firewall COM stand-in, built by the command that needs it
+STUBS="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
+gcc -shared -fPIC -O2 -o "$STUBS/ndi/libndi.so" "$STUBS/ndi/ndi.c" -lpthread
+export PATH="$STUBS:$PATH"
+export LD_LIBRARY_PATH="$STUBS/ndi${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
+export PULSE_SERVER=unix:/var/run/pulse/native
+sh "$STUBS/pulse/up.sh"
+export UPDATE_STANDIN_PORT="${UPDATE_STANDIN_PORT:-8765}"
+export UPDATE_STANDIN_FILE="${UPDATE_STANDIN_FILE:-$STUBS/updates/version.xml}"
+export http_proxy="http://127.0.0.1:$UPDATE_STANDIN_PORT"
+export MONO_IOMAP=all
+if ! (exec 3<>"/dev/tcp/127.0.0.1/$UPDATE_STANDIN_PORT") 2>/dev/null; then
+    nohup python3 "$STUBS/updates/server.py" >/dev/null 2>&1 &
+    sleep 1
+fi

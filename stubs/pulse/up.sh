@@ -1,0 +1,9 @@
+#!/bin/sh
+# Brings up the real PulseAudio host in system mode with the loopback of system.pa, and a
+# low-latency parec on its monitor that keeps it from idling. Does nothing when it is up.
+export PULSE_SERVER=unix:/var/run/pulse/native
+if ! pactl info >/dev/null 2>&1; then
+    pulseaudio --system --daemonize=yes --disallow-exit --exit-idle-time=-1 -n -F "$(dirname "$0")/system.pa" 2>/dev/null
+    for i in 1 2 3 4 5 6 7 8 9 10; do pactl info >/dev/null 2>&1 && break; sleep 0.5; done
+    nohup parec --latency-msec=20 -d loopback.monitor >/dev/null 2>&1 &
+fi

@@ -1,0 +1,65 @@
+Imports System.IO
+Imports dalviNia
+
+Public Class NDISendTests
+
+    ''' <summary>
+    ''' 29.97 goes out as 30000/1001; video timestamps step one frame at that rate; a frame without
+    ''' data is not sent.
+    ''' </summary>
+    <Fact>
+    Public Sub NtscRateIsAFractionAndVideoTimestampsStepOneFrame()
+        Dim dir As String = NewNdiDir()
+        Using ndi As NDISendBase = NDISendBase.Create("Rate", 29.97F)
+            Dim px(63) As Byte
+            Dim h As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(px, Runtime.InteropServices.GCHandleType.Pinned)
+            Assert.Equal(0L, ndi.GenerateVideoTimestamp())
+            Assert.Equal(333666L, ndi.GenerateVideoTimestamp())
+            ndi.SendVideo(IntPtr.Zero, New Size(4, 4), 16, 0)
+            Assert.False(File.Exists(Path.Combine(dir, "Rate", "video.txt")))
+            ndi.SendVideo(h.AddrOfPinnedObject(), New Size(4, 4), 16, ndi.GenerateVideoTimestamp())
+            h.Free()
+            Assert.Equal("4 4 BGRA 30000/1001 frames=1 timecode=667333", File.ReadAllText(Path.Combine(dir, "Rate", "video.txt")).Trim())
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(59.94F, "60000/1001")>
+    <InlineData(25.0F, "25/1")>
+    Public Sub FrameRatesBecomeFractions(rate As Single, fraction As String)
+        Dim dir As String = NewNdiDir()
+        Using ndi As NDISendBase = NDISendBase.Create("R", rate)
+            Dim px(3) As Byte
+            Dim h As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(px, Runtime.InteropServices.GCHandleType.Pinned)
+            ndi.SendVideo(h.AddrOfPinnedObject(), New Size(1, 1), 4, 0)
+            h.Free()
+            Assert.Equal(fraction, File.ReadAllText(Path.Combine(dir, "R", "sender.txt")).Trim())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Audio timestamps count the samples sent so far; samples go out planar.
+    ''' </summary>
+    <Fact>
+    Public Sub AudioTimestampsCountSamples()
+        Dim dir As String = NewNdiDir()
+        Using ndi As NDISendBase = NDISendBase.Create("Audio", 30)
+            Assert.Equal(0L, ndi.GenerateAudioTimestamp(48000, 480))
+            Assert.Equal(100000L, ndi.GenerateAudioTimestamp(48000, 960))
+            Assert.Equal(300000L, ndi.GenerateAudioTimestamp(48000, 480))
+            ndi.SendAudio(New Single() {1, 2, 3, -1, -2, -3}, 48000, 2, 3, 300000)
+            Assert.Equal("48000 2 samples=3 timecode=300000", File.ReadAllText(Path.Combine(dir, "Audio", "audio.txt")).Trim())
+            Dim raw As Byte() = File.ReadAllBytes(Path.Combine(dir, "Audio", "audio.raw"))
+            Assert.Equal(-1.0F, BitConverter.ToSingle(raw, 12))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SenderTheRuntimeRefusesThrows()
+        Dim f As String = Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("NDI_STANDIN_DIR", Path.Combine(f, "x"))
+        Assert.Throws(Of HALException)(Function() NDISendBase.Create("No", 30))
+        File.Delete(f)
+    End Sub
+
+End Class
