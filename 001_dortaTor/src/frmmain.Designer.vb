@@ -82,7 +82,7 @@ Partial Class frmmain
 		Me.lblProvider.ForeColor = System.Drawing.Color.Gray
 		Me.lblProvider.Location = New System.Drawing.Point(406, 58)
 		Me.lblProvider.Name = "lblProvider"
-		Me.lblProvider.Size = New System.Drawing.Size(117, 12)
+		Me.lblProvider.Size = New System.Drawing.Size(117, 14)
 		Me.lblProvider.TabIndex = 3
 		Me.lblProvider.TextAlign = System.Drawing.ContentAlignment.MiddleRight
 		'
