@@ -2,8 +2,8 @@
 # Builds everything and runs all tests under Xvfb; ends with "N passed, N failed" and keeps the
 # test runner's exit code.
 cd "$(dirname "$0")"
-# The update tests write the file their own update stand-in serves.
-export UPDATE_STANDIN_PORT=8766 UPDATE_STANDIN_FILE=/tmp/update-test.xml
+# The tests keep to their own update stand-in and firewall rules file.
+export UPDATE_STANDIN_PORT=8766 UPDATE_STANDIN_FILE=/tmp/update-test.xml FIREWALL_STANDIN_FILE=/tmp/firewall-test-rules.txt
 source stubs/env.sh
 log=$(mktemp)
 xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests 2>&1 | tee "$log"

@@ -23,6 +23,25 @@ Public Class NDISendTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Video is clocked: frames go out no faster than the sender's rate, which is what holds
+    ''' capture to MaximumFrameRate.
+    ''' </summary>
+    <Fact>
+    Public Sub VideoIsPacedToTheFrameRate()
+        NewNdiDir()
+        Using ndi As NDISendBase = NDISendBase.Create("Paced", 10)
+            Dim px(3) As Byte
+            Dim h As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(px, Runtime.InteropServices.GCHandleType.Pinned)
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            For n As Integer = 1 To 4
+                ndi.SendVideo(h.AddrOfPinnedObject(), New Size(1, 1), 4, 0)
+            Next
+            h.Free()
+            Assert.InRange(watch.ElapsedMilliseconds, 290, 1000)
+        End Using
+    End Sub
+
     <Theory>
     <InlineData(59.94F, "60000/1001")>
     <InlineData(25.0F, "25/1")>
