@@ -70,6 +70,10 @@ Public Class WASAPIAudioProvider
                 Dim flags As AudioClientBufferFlags
                 Dim buffer As IntPtr = m_CaptureClient.GetBuffer(frames, flags)
                 data.SetInterleaved(buffer, m_Format.BitsPerSample, m_Format.SampleRate, m_Format.Channels, frames)
+                ' A silent packet's data is to be ignored and taken as silence.
+                If ((flags And AudioClientBufferFlags.Silent) <> 0) Then
+                    Array.Clear(data.Data, 0, frames * m_Format.Channels)
+                End If
                 m_CaptureClient.ReleaseBuffer(frames)
             Else
                 data.Samples = 0
