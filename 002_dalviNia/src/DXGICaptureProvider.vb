@@ -179,11 +179,7 @@ Public Class DXGICaptureProvider
                 Return Lost()
             End If
             data.NextFrame(rect.Size)
-            Dim row(data.Stride - 1) As Byte
-            For y As Integer = 0 To rect.Height - 1
-                Marshal.Copy(New IntPtr(mapped.pData.ToInt64() + CLng(mapped.RowPitch) * y), row, 0, row.Length)
-                Marshal.Copy(row, 0, New IntPtr(data.Data.ToInt64() + CLng(data.Stride) * y), row.Length)
-            Next
+            data.CopyRows(mapped.pData, CInt(mapped.RowPitch))
             m_Context.Unmap(m_Staging, 0)
 
             If (m_Settings.ShowCursor) Then

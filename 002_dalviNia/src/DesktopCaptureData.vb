@@ -32,6 +32,17 @@ Public Class DesktopCaptureData
         End If
     End Sub
 
+    ''' <summary>
+    ''' Fills Data from src, whose rows are srcStride bytes apart.
+    ''' </summary>
+    Public Sub CopyRows(src As IntPtr, srcStride As Integer)
+        Dim row(Stride - 1) As Byte
+        For y As Integer = 0 To Size.Height - 1
+            Marshal.Copy(New IntPtr(src.ToInt64() + CLng(srcStride) * y), row, 0, Stride)
+            Marshal.Copy(row, 0, New IntPtr(Data.ToInt64() + CLng(Stride) * y), Stride)
+        Next
+    End Sub
+
     Private Sub Free()
         If (Data <> IntPtr.Zero) Then
             Marshal.FreeHGlobal(Data)

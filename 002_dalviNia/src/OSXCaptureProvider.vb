@@ -91,11 +91,7 @@ Public Class OSXCaptureProvider
             data.NextFrame(rect.Size)
             Dim bits As System.Drawing.Imaging.BitmapData = m_Bitmap.LockBits(New System.Drawing.Rectangle(0, 0, rect.Width, rect.Height), System.Drawing.Imaging.ImageLockMode.ReadOnly, m_Bitmap.PixelFormat)
             Try
-                Dim row(data.Stride - 1) As Byte
-                For y As Integer = 0 To rect.Height - 1
-                    Runtime.InteropServices.Marshal.Copy(New IntPtr(bits.Scan0.ToInt64() + CLng(bits.Stride) * y), row, 0, data.Stride)
-                    Runtime.InteropServices.Marshal.Copy(row, 0, New IntPtr(data.Data.ToInt64() + CLng(data.Stride) * y), data.Stride)
-                Next
+                data.CopyRows(bits.Scan0, bits.Stride)
             Finally
                 m_Bitmap.UnlockBits(bits)
             End Try
