@@ -12,4 +12,4 @@ if [ -z "$DISPLAY" ]; then
     sleep 1
     echo "Xvfb on :99 (screenshot: import -display :99 -window root shot.png)"
 fi
-exec mono "$out/dortaTor.exe"
+http_proxy="$UPDATE_STANDIN_PROXY" exec mono "$out/dortaTor.exe"

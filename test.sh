@@ -6,7 +6,8 @@ cd "$(dirname "$0")"
 export UPDATE_STANDIN_PORT=8766 UPDATE_STANDIN_FILE=/tmp/update-test.xml FIREWALL_STANDIN_FILE=/tmp/firewall-test-rules.txt
 source stubs/env.sh
 log=$(mktemp)
-xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests 2>&1 | tee "$log"
+dotnet build tests -nologo || exit 1
+http_proxy="$UPDATE_STANDIN_PROXY" xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests --no-build 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
 summary=$(grep -E "(Passed|Failed)!  - " "$log" | tail -1)
 passed=$(echo "$summary" | sed -n 's/.*Passed: *\([0-9]*\).*/\1/p')

@@ -13,8 +13,9 @@ export PULSE_SERVER=unix:/var/run/pulse/native
 sh "$STUBS/pulse/up.sh"
 export UPDATE_STANDIN_PORT="${UPDATE_STANDIN_PORT:-8765}"
 export UPDATE_STANDIN_FILE="${UPDATE_STANDIN_FILE:-$STUBS/updates/version.xml}"
-export http_proxy="http://127.0.0.1:$UPDATE_STANDIN_PORT"
-export MONO_IOMAP=all
+# Set as http_proxy on the program and the test run alone, never on restore or build: NuGet would
+# send its requests through it.
+export UPDATE_STANDIN_PROXY="http://127.0.0.1:$UPDATE_STANDIN_PORT"
 if ! (exec 3<>"/dev/tcp/127.0.0.1/$UPDATE_STANDIN_PORT") 2>/dev/null; then
     nohup python3 "$STUBS/updates/server.py" >/dev/null 2>&1 &
     sleep 1
