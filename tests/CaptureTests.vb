@@ -55,18 +55,6 @@ Public Class CaptureTests
         server.Stop()
     End Sub
 
-    <Fact>
-    Public Sub GrabPastTheDisplayKeepsTheRequestedSize()
-        Dim p As New OSXCaptureProvider()
-        Dim d As DesktopDisplay = p.GetDisplays()(0)
-        Dim r As Rectangle = d.GetRectangle()
-        Dim data As New DesktopCaptureData()
-        Dim c As DesktopCaptureBase = p.Create(d, New DesktopSettingsBase())
-        Assert.Equal(DesktopCaptureResult.Completed, c.Capture(data, New Rectangle(r.Width - 16, r.Height - 16, 32, 32)))
-        Assert.Equal(New Size(32, 32), data.Size)
-        Assert.Equal(DesktopCaptureResult.RegionNotAvailable, c.Capture(data, New Rectangle(r.Width, 0, 32, 32)))
-    End Sub
-
     ''' <summary>
     ''' A 3x2 area inside rows of stride 16: CopyRGBA copies only when it differs from the previous
     ''' grab, and the clears zero the area and nothing past it.

@@ -84,9 +84,11 @@ Public Class FormTests
     ''' </summary>
     <Fact>
     Public Sub ServerKeepsTheComputerAwake()
+        Dim args As String = "caffeinate" & ControlChars.NullChar & "-i" & ControlChars.NullChar & "-w" & ControlChars.NullChar & Process.GetCurrentProcess().Id & ControlChars.NullChar
+        Dim held As Func(Of Integer) = Function() Directory.GetDirectories("/proc").Count(Function(p) File.Exists(p & "/cmdline") AndAlso File.ReadAllText(p & "/cmdline").Contains(args))
+        Dim before As Integer = held()
         Dim server As New DesktopCaptureServer()
-        Dim args As String = "-i" & ControlChars.NullChar & "-w" & ControlChars.NullChar & Process.GetCurrentProcess().Id & ControlChars.NullChar
-        Assert.Contains(Directory.GetDirectories("/proc"), Function(p) File.Exists(p & "/cmdline") AndAlso File.ReadAllText(p & "/cmdline").Contains("caffeinate" & ControlChars.NullChar & args))
+        Assert.Equal(before + 1, held())
     End Sub
 
     ''' <summary>

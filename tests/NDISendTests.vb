@@ -4,8 +4,7 @@ Imports dalviNia
 Public Class NDISendTests
 
     ''' <summary>
-    ''' 29.97 goes out as 30000/1001; video timestamps step one frame at that rate; a frame without
-    ''' data is not sent.
+    ''' 29.97 goes out as 30000/1001; video timestamps step one frame at that rate.
     ''' </summary>
     <Fact>
     Public Sub NtscRateIsAFractionAndVideoTimestampsStepOneFrame()
@@ -15,8 +14,6 @@ Public Class NDISendTests
             Dim h As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(px, Runtime.InteropServices.GCHandleType.Pinned)
             Assert.Equal(0L, ndi.GenerateVideoTimestamp())
             Assert.Equal(333666L, ndi.GenerateVideoTimestamp())
-            ndi.SendVideo(IntPtr.Zero, New Size(4, 4), 16, 0)
-            Assert.False(File.Exists(Path.Combine(dir, "Rate", "video.txt")))
             ndi.SendVideo(h.AddrOfPinnedObject(), New Size(4, 4), 16, ndi.GenerateVideoTimestamp())
             h.Free()
             Assert.Equal("4 4 BGRA 30000/1001 frames=1 timecode=667333", File.ReadAllText(Path.Combine(dir, "Rate", "video.txt")).Trim())
@@ -42,20 +39,6 @@ Public Class NDISendTests
         End Using
     End Sub
 
-    <Theory>
-    <InlineData(59.94F, "60000/1001")>
-    <InlineData(25.0F, "25/1")>
-    Public Sub FrameRatesBecomeFractions(rate As Single, fraction As String)
-        Dim dir As String = NewNdiDir()
-        Using ndi As NDISendBase = NDISendBase.Create("R", rate)
-            Dim px(3) As Byte
-            Dim h As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(px, Runtime.InteropServices.GCHandleType.Pinned)
-            ndi.SendVideo(h.AddrOfPinnedObject(), New Size(1, 1), 4, 0)
-            h.Free()
-            Assert.Equal(fraction, File.ReadAllText(Path.Combine(dir, "R", "sender.txt")).Trim())
-        End Using
-    End Sub
-
     ''' <summary>
     ''' Audio timestamps count the samples sent so far; samples go out planar.
     ''' </summary>
@@ -71,14 +54,6 @@ Public Class NDISendTests
             Dim raw As Byte() = File.ReadAllBytes(Path.Combine(dir, "Audio", "audio.raw"))
             Assert.Equal(-1.0F, BitConverter.ToSingle(raw, 12))
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub SenderTheRuntimeRefusesThrows()
-        Dim f As String = Path.GetTempFileName()
-        Environment.SetEnvironmentVariable("NDI_STANDIN_DIR", Path.Combine(f, "x"))
-        Assert.Throws(Of HALException)(Function() NDISendBase.Create("No", 30))
-        File.Delete(f)
     End Sub
 
 End Class

@@ -47,8 +47,8 @@ Public MustInherit Class NDISendBase
     End Structure
 
     ' "BGRA" as a little-endian FourCC.
-    Private Const FourCC_BGRA As Integer = &H41524742
-    Private Const FrameFormatProgressive As Integer = 1
+    Private Const m_FourCC_BGRA As Integer = &H41524742
+    Private Const m_FrameFormatProgressive As Integer = 1
 
     Protected MustOverride Function NDIlib_initialize() As Boolean
     Protected MustOverride Function NDIlib_send_create(ByRef settings As NDIlib_send_create_t) As IntPtr
@@ -68,18 +68,14 @@ Public MustInherit Class NDISendBase
     ''' runtime won't create throws.
     ''' </summary>
     Protected Sub New(name As String, frameRate As Single)
-        ' 29.97 and 59.94 are the NTSC rates 30000/1001 and 60000/1001; others are rate/1 or, when
-        ' fractional, thousandths.
+        ' 29.97 and 59.94 are the NTSC rates 30000/1001 and 60000/1001; others are rate/1.
         Dim r As Double = Math.Round(CDbl(frameRate), 2)
         If (r = 29.97 OrElse r = 59.94) Then
             m_FrameRateN = CInt(Math.Ceiling(r)) * 1000
             m_FrameRateD = 1001
-        ElseIf (r = Math.Floor(r)) Then
+        Else
             m_FrameRateN = CInt(r)
             m_FrameRateD = 1
-        Else
-            m_FrameRateN = CInt(r * 1000)
-            m_FrameRateD = 1000
         End If
         If Not NDIlib_initialize() Then
             Throw New HALException("NDI could not be initialised.")
@@ -120,11 +116,11 @@ Public MustInherit Class NDISendBase
         Dim frame As New NDIlib_video_frame_v2_t()
         frame.xres = sz.Width
         frame.yres = sz.Height
-        frame.FourCC = FourCC_BGRA
+        frame.FourCC = m_FourCC_BGRA
         frame.frame_rate_N = m_FrameRateN
         frame.frame_rate_D = m_FrameRateD
         frame.picture_aspect_ratio = CSng(sz.Width / sz.Height)
-        frame.frame_format_type = FrameFormatProgressive
+        frame.frame_format_type = m_FrameFormatProgressive
         frame.timecode = timestamp
         frame.p_data = data
         frame.line_stride_in_bytes = stride

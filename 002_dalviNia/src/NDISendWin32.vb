@@ -11,18 +11,18 @@ Public Class NDISendWin32
     End Sub
 
     Private Class X64
-        Private Const Dll As String = "Processing.NDI.Lib.x64.dll"
-        <DllImport(Dll)> Public Shared Function NDIlib_initialize() As <MarshalAs(UnmanagedType.U1)> Boolean
+        Private Const m_Dll As String = "Processing.NDI.Lib.x64.dll"
+        <DllImport(m_Dll)> Public Shared Function NDIlib_initialize() As <MarshalAs(UnmanagedType.U1)> Boolean
         End Function
-        <DllImport(Dll)> Public Shared Function NDIlib_send_create(ByRef settings As NDIlib_send_create_t) As IntPtr
+        <DllImport(m_Dll)> Public Shared Function NDIlib_send_create(ByRef settings As NDIlib_send_create_t) As IntPtr
         End Function
-        <DllImport(Dll)> Public Shared Sub NDIlib_send_destroy(instance As IntPtr)
+        <DllImport(m_Dll)> Public Shared Sub NDIlib_send_destroy(instance As IntPtr)
         End Sub
-        <DllImport(Dll)> Public Shared Sub NDIlib_send_send_video_v2(instance As IntPtr, ByRef frame As NDIlib_video_frame_v2_t)
+        <DllImport(m_Dll)> Public Shared Sub NDIlib_send_send_video_v2(instance As IntPtr, ByRef frame As NDIlib_video_frame_v2_t)
         End Sub
-        <DllImport(Dll)> Public Shared Sub NDIlib_send_send_audio_v2(instance As IntPtr, ByRef frame As NDIlib_audio_frame_v2_t)
+        <DllImport(m_Dll)> Public Shared Sub NDIlib_send_send_audio_v2(instance As IntPtr, ByRef frame As NDIlib_audio_frame_v2_t)
         End Sub
-        <DllImport(Dll)> Public Shared Function NDIlib_send_get_no_connections(instance As IntPtr, timeoutMs As UInteger) As Integer
+        <DllImport(m_Dll)> Public Shared Function NDIlib_send_get_no_connections(instance As IntPtr, timeoutMs As UInteger) As Integer
         End Function
     End Class
 
@@ -30,18 +30,18 @@ Public Class NDISendWin32
     ''' NDI's entry points are cdecl; a 32-bit DllImport would otherwise assume stdcall.
     ''' </summary>
     Private Class X86
-        Private Const Dll As String = "Processing.NDI.Lib.x86.dll"
-        <DllImport(Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Function NDIlib_initialize() As <MarshalAs(UnmanagedType.U1)> Boolean
+        Private Const m_Dll As String = "Processing.NDI.Lib.x86.dll"
+        <DllImport(m_Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Function NDIlib_initialize() As <MarshalAs(UnmanagedType.U1)> Boolean
         End Function
-        <DllImport(Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Function NDIlib_send_create(ByRef settings As NDIlib_send_create_t) As IntPtr
+        <DllImport(m_Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Function NDIlib_send_create(ByRef settings As NDIlib_send_create_t) As IntPtr
         End Function
-        <DllImport(Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Sub NDIlib_send_destroy(instance As IntPtr)
+        <DllImport(m_Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Sub NDIlib_send_destroy(instance As IntPtr)
         End Sub
-        <DllImport(Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Sub NDIlib_send_send_video_v2(instance As IntPtr, ByRef frame As NDIlib_video_frame_v2_t)
+        <DllImport(m_Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Sub NDIlib_send_send_video_v2(instance As IntPtr, ByRef frame As NDIlib_video_frame_v2_t)
         End Sub
-        <DllImport(Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Sub NDIlib_send_send_audio_v2(instance As IntPtr, ByRef frame As NDIlib_audio_frame_v2_t)
+        <DllImport(m_Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Sub NDIlib_send_send_audio_v2(instance As IntPtr, ByRef frame As NDIlib_audio_frame_v2_t)
         End Sub
-        <DllImport(Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Function NDIlib_send_get_no_connections(instance As IntPtr, timeoutMs As UInteger) As Integer
+        <DllImport(m_Dll, CallingConvention:=CallingConvention.Cdecl)> Public Shared Function NDIlib_send_get_no_connections(instance As IntPtr, timeoutMs As UInteger) As Integer
         End Function
     End Class
 

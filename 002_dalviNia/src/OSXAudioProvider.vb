@@ -9,8 +9,8 @@ Public Class OSXAudioProvider
     Private Const ALC_CAPTURE_DEVICE_SPECIFIER As Integer = &H310
     Private Const ALC_CAPTURE_SAMPLES As Integer = &H312
     Private Const AL_FORMAT_STEREO16 As Integer = &H1103
-    Private Const SampleRate As Integer = 48000
-    Private Const Channels As Integer = 2
+    Private Const m_SampleRate As Integer = 48000
+    Private Const m_Channels As Integer = 2
 
     <DllImport("openal")>
     Private Shared Function alcGetString(device As IntPtr, param As Integer) As IntPtr
@@ -50,7 +50,7 @@ Public Class OSXAudioProvider
     ''' throws.
     ''' </summary>
     Public Overrides Function Create(device As AudioDevice) As AudioCaptureBase
-        Dim handle As IntPtr = alcCaptureOpenDevice(device.Name, SampleRate, AL_FORMAT_STEREO16, SampleRate)
+        Dim handle As IntPtr = alcCaptureOpenDevice(device.Name, m_SampleRate, AL_FORMAT_STEREO16, m_SampleRate)
         If (handle = IntPtr.Zero) Then
             Throw New HALException("OpenAL could not open " & device.Name)
         End If
@@ -74,10 +74,10 @@ Public Class OSXAudioProvider
             Dim ready As Integer = 0
             alcGetIntegerv(m_Device, ALC_CAPTURE_SAMPLES, 1, ready)
             If (ready > 0) Then
-                Dim buffer As IntPtr = Marshal.AllocHGlobal(ready * Channels * 2)
+                Dim buffer As IntPtr = Marshal.AllocHGlobal(ready * m_Channels * 2)
                 Try
                     alcCaptureSamples(m_Device, buffer, ready)
-                    data.SetInterleaved(buffer, 16, SampleRate, Channels, ready)
+                    data.SetInterleaved(buffer, 16, m_SampleRate, m_Channels, ready)
                 Finally
                     Marshal.FreeHGlobal(buffer)
                 End Try

@@ -6,15 +6,15 @@ Imports NAudio.CoreAudioApi
 Public Class WASAPIAudioProvider
     Inherits AudioProviderBase
 
-    Private Const LoopbackName As String = "Loopback"
+    Private Const m_LoopbackName As String = "Loopback"
     ''' <summary>
     ''' The shared-mode buffer: one second, in 100 ns units.
     ''' </summary>
-    Private Const BufferDuration As Long = 10000000
+    Private Const m_BufferDuration As Long = 10000000
 
     Public Overrides Function GetDevices() As AudioDevice()
         Dim devices As New List(Of AudioDevice)
-        devices.Add(New AudioDevice(LoopbackName))
+        devices.Add(New AudioDevice(m_LoopbackName))
         For Each d As MMDevice In New MMDeviceEnumerator().EnumerateAudioEndPoints(DataFlow.Capture, DeviceState.Active)
             devices.Add(New AudioDevice(d.FriendlyName))
         Next
@@ -29,7 +29,7 @@ Public Class WASAPIAudioProvider
         Dim enumerator As New MMDeviceEnumerator()
         Dim endpoint As MMDevice = Nothing
         Dim flags As AudioClientStreamFlags = AudioClientStreamFlags.None
-        If (device.Name = LoopbackName) Then
+        If (device.Name = m_LoopbackName) Then
             endpoint = enumerator.GetDefaultAudioEndpoint(DataFlow.Render, Role.Multimedia)
             flags = AudioClientStreamFlags.Loopback
         Else
@@ -40,7 +40,7 @@ Public Class WASAPIAudioProvider
             Next
         End If
         Dim client As AudioClient = endpoint.AudioClient
-        client.Initialize(AudioClientShareMode.Shared, flags, BufferDuration, 0, client.MixFormat, Guid.Empty)
+        client.Initialize(AudioClientShareMode.Shared, flags, m_BufferDuration, 0, client.MixFormat, Guid.Empty)
         client.Start()
         Return New WASAPICapture(client)
     End Function

@@ -7,14 +7,14 @@ Imports System.Globalization
 Public Class Win32Settings
     Inherits DesktopSettingsBase
 
-    Private Const KeyName As String = "Software\calneRel\Desktop Capture"
+    Private Const m_KeyName As String = "Software\calneRel\Desktop Capture"
 
     ''' <summary>
     ''' A missing key or value keeps the default. The frame rate is an invariant string and the
     ''' Booleans "True" or "False", so each reads back as it was saved.
     ''' </summary>
     Public Overrides Sub Load()
-        Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(KeyName)
+        Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(m_KeyName)
             If (key IsNot Nothing) Then
                 m_ShowCursor = CBool(key.GetValue("ShowCursor", m_ShowCursor))
                 m_AudioDevice = CStr(key.GetValue("AudioDevice", m_AudioDevice))
@@ -27,7 +27,7 @@ Public Class Win32Settings
     End Sub
 
     Public Overrides Sub [Save]()
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(KeyName)
+        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(m_KeyName)
             key.SetValue("ShowCursor", m_ShowCursor.ToString())
             key.SetValue("AudioDevice", m_AudioDevice)
             key.SetValue("MaximumFrameRate", m_MaximumFrameRate.ToString("R", CultureInfo.InvariantCulture))
