@@ -24,11 +24,14 @@ Friend Class Win32Window
 
     ''' <summary>
     ''' Read at each call, so a moved or resized window gives its new rectangle. A window that has
-    ''' closed gives an empty one.
+    ''' closed gives an empty one. The visible frame, so a maximized window lies inside its display;
+    ''' GetWindowRect where desktop composition is off.
     ''' </summary>
     Public Overrides Function GetRectangle() As Rectangle
         Dim r As New RECT()
-        User32.GetWindowRect(New IntPtr(m_UniqueID), r)
+        If (Dwmapi.DwmGetWindowAttribute(New IntPtr(m_UniqueID), Dwmapi.DWMWA_EXTENDED_FRAME_BOUNDS, r, Runtime.InteropServices.Marshal.SizeOf(r)) <> 0) Then
+            User32.GetWindowRect(New IntPtr(m_UniqueID), r)
+        End If
         Return New Rectangle(r.Left, r.Top, r.Right - r.Left, r.Bottom - r.Top)
     End Function
 
