@@ -88,7 +88,8 @@ Public Class FormTests
         Dim held As Func(Of Integer) = Function() Directory.GetDirectories("/proc").Count(Function(p) File.Exists(p & "/cmdline") AndAlso File.ReadAllText(p & "/cmdline").Contains(args))
         Dim before As Integer = held()
         Dim server As New DesktopCaptureServer()
-        Assert.Equal(before + 1, held())
+        ' The new process shows its own command line once it has started caffeinate.
+        WaitFor(Function() held() = before + 1, 3)
     End Sub
 
     ''' <summary>
