@@ -178,7 +178,8 @@ Public Class DesktopCaptureServer
     End Sub
 
     ''' <summary>
-    ''' The capture thread is joined first. The update thread disposes every instance when it exits.
+    ''' The capture thread is joined first. The update thread disposes every instance when it exits,
+    ''' after the capture thread has ended.
     ''' A join that times out still clears the reference; the threads are background threads.
     ''' </summary>
     Private Sub StopCapture()
@@ -561,6 +562,9 @@ Public Class DesktopCaptureServer
                     System.Threading.Thread.Sleep(500)
                 Next
             End While
+            ' The capture thread sees the same flag and may still be grabbing: the captures are
+            ' disposed once it has ended.
+            m_CaptureThread.Join()
             For Each i As CaptureInstance In m_Displays
                 i.DisposeAll()
             Next
