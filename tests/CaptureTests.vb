@@ -56,6 +56,24 @@ Public Class CaptureTests
     End Sub
 
     ''' <summary>
+    ''' Job 6: "none" chosen while nobody watches, so the audio thread is in its idle sleep, stops the
+    ''' old device: a receiver that comes later gets no audio.
+    ''' </summary>
+    <Fact>
+    Public Sub AudioDeviceChangedWhileUnwatchedLeavesNoOldCapture()
+        Dim dir As String = NewNdiDir()
+        Dim server As New DesktopCaptureServer()
+        server.Start()
+        Threading.Thread.Sleep(1300)
+        server.UpdateSettings(New DesktopSettingsBase With {.AudioDevice = New NullAudioDevice().Name})
+        Watch(dir, "Display1")
+        Threading.Thread.Sleep(3000)
+        Dim sent As Boolean = File.Exists(Path.Combine(dir, "Display1", "audio.txt"))
+        server.Stop()
+        Assert.False(sent)
+    End Sub
+
+    ''' <summary>
     ''' A 3x2 area inside rows of stride 16: CopyRGBA copies only when it differs from the previous
     ''' grab, and the clears zero the area and nothing past it.
     ''' </summary>

@@ -200,7 +200,9 @@ Public Class DesktopCaptureServer
     Private Sub StopAudio()
         If m_AudioThread IsNot Nothing Then
             m_ExitAudioThread = True
-            m_AudioThread.Join(500)
+            ' Waits out the thread's one-second idle sleep: StartAudio clears the flag, so a thread
+            ' still running would go on sending from the old device.
+            m_AudioThread.Join()
             m_AudioThread = Nothing
         End If
     End Sub
