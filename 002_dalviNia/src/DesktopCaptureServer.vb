@@ -365,7 +365,7 @@ Public Class DesktopCaptureServer
                         System.Threading.Thread.Sleep(200)
                     ElseIf (res = DesktopCaptureResult.Completed) Then
                         If (captured) Then
-                            m_FPS += 1
+                            System.Threading.Interlocked.Increment(m_FPS)
                         Else
                             WaitOneFrame()
                         End If
@@ -395,11 +395,7 @@ Public Class DesktopCaptureServer
     ''' </summary>
     Public ReadOnly Property FPS As Integer
         Get
-            Try
-                Return m_FPS
-            Finally
-                m_FPS = 0
-            End Try
+            Return System.Threading.Interlocked.Exchange(m_FPS, 0)
         End Get
     End Property
 
@@ -532,7 +528,9 @@ Public Class DesktopCaptureServer
                     For Each i2 As CaptureInstance In m_Windows
 
                         If (i2.NDI.Connections() > 0 AndAlso i.Rectangle.Contains(i2.Rectangle)) Then
-                            Dim rec = ModRec(i2.Rectangle, i.Rectangle)
+                            ' Aligned inside the grabbed rectangle, so the region never reaches past the
+                            ' frame it is cut from.
+                            Dim rec = ModRec(i2.Rectangle, s.Rectangle)
                             ' Made relative to s.Rectangle while both are still in desktop
                             ' coordinates. This must run before s.Rectangle is shifted below.
                             rec.X -= s.Rectangle.X
@@ -590,9 +588,9 @@ Public Class DesktopCaptureServer
     End Sub
 
     ''' <summary>
-    ''' Rounds width and height up to a multiple of PixelAlign. If that passes the container's right
-    ''' or bottom edge, one PixelAlign is taken off. With align 16, width 1000 becomes 1008, or 992
-    ''' if past the edge. Position is never changed.
+    ''' Rounds width and height up to a multiple of PixelAlign. While that passes the container's
+    ''' right or bottom edge, one PixelAlign is taken off. With align 16, width 1000 becomes 1008, or
+    ''' 992 if past the edge. Position is never changed.
     ''' </summary>
     Private Function ModRec(rec As Rectangle, containerRec As Rectangle) As Rectangle
         Dim pixelAlign = m_Utils.PixelAlign
@@ -602,12 +600,12 @@ Public Class DesktopCaptureServer
         While (rec.Height Mod pixelAlign <> 0)
             rec.Height += 1
         End While
-        If (rec.Right > containerRec.Right) Then
+        While (rec.Right > containerRec.Right)
             rec.Width -= pixelAlign
-        End If
-        If (rec.Bottom > containerRec.Bottom) Then
+        End While
+        While (rec.Bottom > containerRec.Bottom)
             rec.Height -= pixelAlign
-        End If
+        End While
         Return rec
     End Function
 

@@ -47,6 +47,7 @@ Public Interface IDXGIOutput
     <PreserveSig> Function GetPrivateData() As Integer
     <PreserveSig> Function SetParent() As Integer
     <PreserveSig> Function GetDesc(ByRef pDesc As DXGI_OUTPUT_DESC) As Integer
+    <PreserveSig> Function GetDisplayModeList() As Integer
     <PreserveSig> Function FindClosestMatchingMode(ByRef pModeToMatch As DXGI_MODE_DESC, ByRef pClosestMatch As DXGI_MODE_DESC, ByRef pConcernedDevice As IntPtr) As Integer
     <PreserveSig> Function WaitForVBlank() As Integer
     <PreserveSig> Function TakeOwnership(ByRef pDevice As IntPtr, ByVal Exclusive As Boolean) As Integer
