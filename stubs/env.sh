@@ -3,7 +3,7 @@
 #   stubs/ndi        NDI runtime stand-in (libndi.so), found through LD_LIBRARY_PATH
 #   stubs/caffeinate macOS caffeinate stand-in, found through PATH
 #   stubs/pulse      the real PulseAudio with the "Loopback" null sink
-#   stubs/updates    update-server stand-in, reached through http_proxy
+#   stubs/updates    update-server stand-in, reached through http_proxy, answering over https
 #   stubs/firewall   Windows Firewall COM stand-in, built by the command that needs it
 STUBS="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
 gcc -shared -fPIC -O2 -o "$STUBS/ndi/libndi.so" "$STUBS/ndi/ndi.c" -lpthread
@@ -16,6 +16,14 @@ export UPDATE_STANDIN_FILE="${UPDATE_STANDIN_FILE:-$STUBS/updates/version.xml}"
 # Set as http_proxy on the program and the test run alone, never on restore or build: NuGet would
 # send its requests through it.
 export UPDATE_STANDIN_PROXY="http://127.0.0.1:$UPDATE_STANDIN_PORT"
+# The stand-in's certificate for updates.example (no CA: it vouches for that name alone), made once
+# and trusted by this user's Mono, not by the system.
+if [ ! -f "$STUBS/updates/cert.pem" ]; then
+    openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj /CN=updates.example \
+        -addext subjectAltName=DNS:updates.example -addext basicConstraints=critical,CA:FALSE \
+        -keyout "$STUBS/updates/key.pem" -out "$STUBS/updates/cert.pem" 2>/dev/null
+fi
+cert-sync --user --quiet "$STUBS/updates/cert.pem"
 if ! (exec 3<>"/dev/tcp/127.0.0.1/$UPDATE_STANDIN_PORT") 2>/dev/null; then
     nohup python3 "$STUBS/updates/server.py" >/dev/null 2>&1 &
     sleep 1

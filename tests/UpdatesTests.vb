@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The update rules, through the update stand-in: each test writes the version file it serves
-''' ($UPDATE_STANDIN_FILE), which Updates downloads through http_proxy.
+''' ($UPDATE_STANDIN_FILE), which Updates downloads over https through http_proxy.
 ''' </summary>
 Public Class UpdatesTests
 

@@ -23,6 +23,7 @@ Friend Class UIButton
         ' Alpha mixes toward white, so enabled text is 80% of the way from the border colour to
         ' white and disabled text only 20%.
         m_TextColor = UIFramework.Alpha(m_BorderColor, 0.8F)
+        DisposeBrushes()
         m_TextBrush = New SolidBrush(m_TextColor)
         m_DisabledTextColor = UIFramework.Alpha(m_BorderColor, 0.2F)
         m_DisabledTextBrush = New SolidBrush(m_DisabledTextColor)
@@ -32,6 +33,21 @@ Friend Class UIButton
         ' separate pressed state.
         FlatAppearance.MouseOverBackColor = UIFramework.Brighten(c, m_Multiplier)
         FlatAppearance.MouseDownBackColor = UIFramework.Brighten(c, m_Multiplier)
+    End Sub
+
+    ''' <summary>
+    ''' Frees the brushes of the current colour, before SetColor replaces them and when the button
+    ''' is disposed.
+    ''' </summary>
+    Private Sub DisposeBrushes()
+        If m_TextBrush IsNot Nothing Then m_TextBrush.Dispose()
+        If m_DisabledTextBrush IsNot Nothing Then m_DisabledTextBrush.Dispose()
+        If m_BackgroundBrush IsNot Nothing Then m_BackgroundBrush.Dispose()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then DisposeBrushes()
+        MyBase.Dispose(disposing)
     End Sub
 
     '#Region "BaseButton"

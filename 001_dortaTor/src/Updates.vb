@@ -3,7 +3,8 @@
 ''' </summary>
 Public Class Updates
 
-    Private Const m_URL As String = "http://updates.example/download/desktopcaptureversion.xml"
+    ' Over https, so the version and the link are the update server's own.
+    Private Const m_URL As String = "https://updates.example/download/desktopcaptureversion.xml"
     Private m_Version As Version = New Version(0, 0, 0, 0)
     Private m_Link As String
 

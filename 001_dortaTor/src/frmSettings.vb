@@ -57,6 +57,12 @@ Public Class frmSettings
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
 
+        ' Loading failed before there were settings, so OK keeps nothing, as Cancel does.
+        If Settings Is Nothing Then
+            cmdCancel_Click(sender, e)
+            Return
+        End If
+
         Settings.ShowCursor = chkShowCursor.Checked
 
         Dim ad As AudioDevice = CType(cboAudioSource.SelectedItem, AudioDevice)
@@ -64,8 +70,10 @@ Public Class frmSettings
         If ad IsNot Nothing Then Settings.AudioDevice = ad.Name
 
         Dim fr As Single = 30
-        ' Invariant culture because the items always use "." as the decimal separator.
-        Single.TryParse(CStr(cboMaxFrameRate.SelectedItem), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, fr)
+        Dim parsed As Single
+        ' Invariant culture because the items always use "." as the decimal separator. No selected
+        ' item keeps the default.
+        If Single.TryParse(CStr(cboMaxFrameRate.SelectedItem), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, parsed) Then fr = parsed
         Settings.MaximumFrameRate = fr
 
         Settings.Minimise = chkMinimise.Checked
