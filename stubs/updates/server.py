@@ -31,11 +31,11 @@ class Handler(BaseHTTPRequestHandler):
     def do_GET(self):
         path = os.environ.get("UPDATE_STANDIN_FILE") or os.path.join(HERE, "version.xml")
         try:
-            if not isinstance(self.connection, ssl.SSLSocket):
-                raise OSError("not over https")
             with open(path, "rb") as f:
                 body = f.read()
         except OSError:
+            body = None
+        if body is None or not isinstance(self.connection, ssl.SSLSocket):
             self.send_error(404)
             return
         self.send_response(200)
