@@ -23,6 +23,9 @@ if [ ! -f "$STUBS/updates/cert.pem" ]; then
         -addext subjectAltName=DNS:updates.example -addext basicConstraints=critical,CA:FALSE \
         -keyout "$STUBS/updates/key.pem" -out "$STUBS/updates/cert.pem" 2>/dev/null
 fi
+# cert-sync names its BTLS entry by subject hash, so an earlier certificate for the same name (another
+# clone's) would take the new one's file with it when cert-sync removes it: drop that file first.
+rm -f "${XDG_CONFIG_HOME:-$HOME/.config}/.mono/new-certs/Trust/$(openssl x509 -hash -noout -in "$STUBS/updates/cert.pem").0"
 cert-sync --user --quiet "$STUBS/updates/cert.pem"
 if ! (exec 3<>"/dev/tcp/127.0.0.1/$UPDATE_STANDIN_PORT") 2>/dev/null; then
     nohup python3 "$STUBS/updates/server.py" >/dev/null 2>&1 &
