@@ -3,8 +3,8 @@
 # none is set.
 cd "$(dirname "$0")"
 source stubs/env.sh
-out=001_dortaTor/src/bin/Debug/net48
-dotnet build 001_dortaTor/src -v q -nologo || exit 1
+out=dortaTor/bin/Debug/net48
+dotnet build dortaTor -v q -nologo || exit 1
 dotnet build stubs/firewall -o "$out" -v q -nologo || exit 1
 if [ -z "$DISPLAY" ]; then
     export DISPLAY=:99
