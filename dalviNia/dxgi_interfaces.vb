@@ -14,7 +14,7 @@ Public Interface IDXGIAdapter1
     <PreserveSig> Function SetPrivateData() As Integer
     <PreserveSig> Function SetPrivateDataInterface() As Integer
     <PreserveSig> Function GetPrivateData() As Integer
-    <PreserveSig> Function SetParent() As Integer
+    <PreserveSig> Function GetParent() As Integer
     <PreserveSig> Function EnumOutputs(ByVal Output As UInteger, ByRef ppOutput As IDXGIOutput1) As Integer
     ''' <summary>
     ''' DXGI_ADAPTER_DESC is written directly by the native side, so its field layout must match the
@@ -28,14 +28,14 @@ End Interface
     <PreserveSig> Function SetPrivateData() As Integer
     <PreserveSig> Function SetPrivateDataInterface() As Integer
     <PreserveSig> Function GetPrivateData() As Integer
-    <PreserveSig> Function SetParent() As Integer
+    <PreserveSig> Function GetParent() As Integer
 End Interface
 <Guid("2411e7e1-12ac-4ccf-bd14-9798e8534dc0"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
 Public Interface IDXGIAdapter
     <PreserveSig> Function SetPrivateData() As Integer
     <PreserveSig> Function SetPrivateDataInterface() As Integer
     <PreserveSig> Function GetPrivateData() As Integer
-    <PreserveSig> Function SetParent() As Integer
+    <PreserveSig> Function GetParent() As Integer
     <PreserveSig> Function EnumOutputs(ByVal Output As UInteger, ByRef ppOutput As IDXGIOutput1) As Integer
     <PreserveSig> Function GetDesc(ByRef pDesc As DXGI_ADAPTER_DESC) As Integer
     <PreserveSig> Function CheckInterfaceSupport(ByRef InterfaceName As Guid, ByRef pUMDVersion As Long) As Integer
@@ -45,7 +45,7 @@ Public Interface IDXGIOutput
     <PreserveSig> Function SetPrivateData() As Integer
     <PreserveSig> Function SetPrivateDataInterface() As Integer
     <PreserveSig> Function GetPrivateData() As Integer
-    <PreserveSig> Function SetParent() As Integer
+    <PreserveSig> Function GetParent() As Integer
     <PreserveSig> Function GetDesc(ByRef pDesc As DXGI_OUTPUT_DESC) As Integer
     <PreserveSig> Function GetDisplayModeList() As Integer
     <PreserveSig> Function FindClosestMatchingMode(ByRef pModeToMatch As DXGI_MODE_DESC, ByRef pClosestMatch As DXGI_MODE_DESC, ByRef pConcernedDevice As IntPtr) As Integer
@@ -56,7 +56,7 @@ Public Interface IDXGIOutput
     <PreserveSig> Function SetGammaControl() As Integer
     <PreserveSig> Function GetGammaControl() As Integer
     <PreserveSig> Function SetDisplaySurface() As Integer
-    <PreserveSig> Function SetDisplaySurfaceData() As Integer
+    <PreserveSig> Function GetDisplaySurfaceData() As Integer
     <PreserveSig> Function GetFrameStatistics() As Integer
 End Interface
 ''' <summary>
@@ -119,7 +119,7 @@ Public Interface IDXGIFactory1
     <PreserveSig> Function SetPrivateData() As Integer
     <PreserveSig> Function SetPrivateDataInterface() As Integer
     <PreserveSig> Function GetPrivateData() As Integer
-    <PreserveSig> Function SetParent() As Integer
+    <PreserveSig> Function GetParent() As Integer
     ''' <summary>
     ''' Enumeration ends when this returns DXGI_ERROR_NOT_FOUND for the first index past the last
     ''' adapter. Loop on the index until then rather than assuming a count.
@@ -137,7 +137,7 @@ Public Interface IDXGIFactory
     <PreserveSig> Function SetPrivateData() As Integer
     <PreserveSig> Function SetPrivateDataInterface() As Integer
     <PreserveSig> Function GetPrivateData() As Integer
-    <PreserveSig> Function SetParent() As Integer
+    <PreserveSig> Function GetParent() As Integer
     <PreserveSig> Function EnumAdapters(ByVal Adapter As UInteger, ByRef ppAdapter As IDXGIAdapter) As Integer
     <PreserveSig> Function MakeWindowAssociation(ByVal WindowHandle As IntPtr, ByVal Flags As UInteger) As Integer
     <PreserveSig> Function GetWindowAssociation(ByRef pWindowHandle As IntPtr) As Integer
