@@ -305,11 +305,10 @@ Public Class DesktopCaptureServer
                     res = DesktopCaptureResult.Error
                     Dim captured As Boolean = False
                     For Each s As CaptureSet In [set]
-                        Dim ss As CaptureSet = s
-                        If (ss.Capture IsNot Nothing) Then
-                            res = ss.Capture.Capture(data, ss.Rectangle)
+                        If (s.Capture IsNot Nothing) Then
+                            res = s.Capture.Capture(data, s.Rectangle)
                             If (res = DesktopCaptureResult.Completed) Then
-                                For Each r As CaptureRegion In ss.Regions
+                                For Each r As CaptureRegion In s.Regions
                                     Dim i As CaptureInstance = r.Instance
                                     ' VideoLock covers the whole copy and send, so DisposeWindow
                                     ' cannot free the buffer or sender mid-frame.

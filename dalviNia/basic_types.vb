@@ -60,14 +60,12 @@ Public Structure Rectangle
     End Sub
     Public ReadOnly Property Location As Point
         Get
-            Dim p As New Point(X, Y)
-            Return p
+            Return New Point(X, Y)
         End Get
     End Property
     Public ReadOnly Property Size As Size
         Get
-            Dim s As New Size(Width, Height)
-            Return s
+            Return New Size(Width, Height)
         End Get
     End Property
     ''' <summary>
@@ -88,8 +86,7 @@ Public Structure Rectangle
         Dim x1 As Integer = Math.Max(a.X + a.Width, b.X + b.Width)
         Dim y0 As Integer = Math.Min(a.Y, b.Y)
         Dim y1 As Integer = Math.Max(a.Y + a.Height, b.Y + b.Height)
-        Dim r = New Rectangle(x0, y0, x1 - x0, y1 - y0)
-        Return r
+        Return New Rectangle(x0, y0, x1 - x0, y1 - y0)
     End Function
     Public ReadOnly Property Top() As Integer
         Get
