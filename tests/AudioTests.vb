@@ -3,8 +3,8 @@ Imports dalviNia
 Public Class AudioTests
 
     ''' <summary>
-    ''' Job 4: a tone played into the loopback sink comes back through the provider as planar
-    ''' 48 kHz stereo floats.
+    ''' A tone played into the loopback sink comes back through the provider as planar 48 kHz
+    ''' stereo floats.
     ''' </summary>
     <Fact>
     Public Sub LoopbackCaptureGivesThePlayedTone()

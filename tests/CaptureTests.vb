@@ -5,8 +5,8 @@ Imports dalviNia
 Public Class CaptureTests
 
     ''' <summary>
-    ''' Job 2: a watched display is grabbed, sent at its size, skipped while unchanged, and its
-    ''' sender goes when the server stops while the receiver stays.
+    ''' A watched display is grabbed, sent at its size, skipped while unchanged, and its sender goes
+    ''' when the server stops while the receiver stays.
     ''' </summary>
     <Fact>
     Public Sub WatchedDisplayIsSentUntilStop()
@@ -38,7 +38,7 @@ Public Class CaptureTests
     End Sub
 
     ''' <summary>
-    ''' Job 5: audio only gives one source with the audio and no video.
+    ''' Audio only gives one source with the audio and no video.
     ''' </summary>
     <Fact>
     Public Sub AudioOnlySourceCarriesAudioAndNoVideo()
@@ -56,8 +56,8 @@ Public Class CaptureTests
     End Sub
 
     ''' <summary>
-    ''' Job 6: "none" chosen while nobody watches, so the audio thread is in its idle sleep, stops the
-    ''' old device: a receiver that comes later gets no audio.
+    ''' "none" chosen while nobody watches, so the audio thread is in its idle sleep, stops the old
+    ''' device: a receiver that comes later gets no audio.
     ''' </summary>
     <Fact>
     Public Sub AudioDeviceChangedWhileUnwatchedLeavesNoOldCapture()

@@ -26,9 +26,9 @@ Public Class FormTests
     End Sub
 
     ''' <summary>
-    ''' Job 1: the main window starts the server and shows its state, version and provider; closing
-    ''' it stops the server. Job 6: the settings dialog lists "none" first, and choosing it stops
-    ''' the audio while the video goes on.
+    ''' The main window starts the server and shows its state, version and provider; closing it
+    ''' stops the server. The settings dialog lists "none" first, and choosing it stops the audio
+    ''' while the video goes on.
     ''' </summary>
     <Fact>
     Public Sub MainWindowRunsTheServerAndSettingsChangeIt()
@@ -58,7 +58,7 @@ Public Class FormTests
     End Sub
 
     ''' <summary>
-    ''' Job 7: a server thread's failure turns the status red, and a click shows the log.
+    ''' A server thread's failure turns the status red, and a click shows the log.
     ''' </summary>
     <Fact>
     Public Sub ServerErrorShowsInStatusAndLog()
@@ -80,7 +80,7 @@ Public Class FormTests
     End Sub
 
     ''' <summary>
-    ''' Job 10: the server holds the computer awake for as long as this process lives.
+    ''' The server holds the computer awake for as long as this process lives.
     ''' </summary>
     <Fact>
     Public Sub ServerKeepsTheComputerAwake()
@@ -93,7 +93,7 @@ Public Class FormTests
     End Sub
 
     ''' <summary>
-    ''' Job 12: every colour of the button derives from BackColor; ForeColor and FlatStyle stay.
+    ''' Every colour of the button derives from BackColor; ForeColor and FlatStyle stay.
     ''' </summary>
     <Fact>
     Public Sub ButtonColoursDeriveFromBackColor()
