@@ -1,5 +1,5 @@
 ''' <summary>
-''' Check current version of mixer and i fthere is an update available.
+''' Fetches the update server's version of this program and tells whether it is newer.
 ''' </summary>
 Public Class Updates
 
