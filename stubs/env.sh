@@ -27,7 +27,10 @@ fi
 # clone's) would take the new one's file with it when cert-sync removes it: drop that file first.
 rm -f "${XDG_CONFIG_HOME:-$HOME/.config}/.mono/new-certs/Trust/$(openssl x509 -hash -noout -in "$STUBS/updates/cert.pem").0"
 cert-sync --user --quiet "$STUBS/updates/cert.pem"
-if ! (exec 3<>"/dev/tcp/127.0.0.1/$UPDATE_STANDIN_PORT") 2>/dev/null; then
-    nohup python3 "$STUBS/updates/server.py" >/dev/null 2>&1 &
-    sleep 1
-fi
+# This checkout's stand-in takes the port: an earlier one (another checkout's, with its certificate
+# and version file) is stopped first.
+pidfile="/tmp/update-standin-$UPDATE_STANDIN_PORT.pid"
+pkill -F "$pidfile" -f updates/server.py 2>/dev/null && pidwait -F "$pidfile" -f updates/server.py 2>/dev/null
+nohup python3 "$STUBS/updates/server.py" >/dev/null 2>&1 &
+echo $! > "$pidfile"
+sleep 1
